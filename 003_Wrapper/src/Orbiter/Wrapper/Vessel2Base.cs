@@ -40,6 +40,18 @@ namespace Orbiter.Wrapper
         }
         public virtual void DisposeThis() {
         }
+        /// <summary>
+        /// The callbacks that the native Vessel2 sends to the managed vessel.
+        /// </summary>
+        unsafe public virtual Orbiter.Interfaces.Vessel2Callback CallbackSetting {
+            get { return Module1.CallbackSetting(vessel2); }
+        }
+        /// <summary>
+        /// The lift coefficient that the host gets from the native Vessel2 at this angle of attack.
+        /// </summary>
+        unsafe public virtual double LiftCoefficient(double angleOfAttack) {
+            return Module1.LiftCoefficient(vessel2, angleOfAttack);
+        }
         unsafe public virtual void SetClassCaps(System.IntPtr configuration) {
             Module1.re(vessel2, configuration);	
         }
