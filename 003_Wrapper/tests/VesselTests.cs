@@ -48,6 +48,16 @@ namespace Orbiter.Wrapper.Tests
         }
 
         [Fact]
+        public void Vessel2BaseSendsEachCallbackToTheHostDefault()
+        {
+            IntPtr hObj = Module1.CreateVessel("GL-03", "DeltaGlider");
+            Shuttle shuttle = new Shuttle();
+            Vessel.Init(hObj, 1, shuttle);
+            foreach (var step in Host.Session) step.Send(shuttle.Base);
+            Assert.Equal((Vessel2Callback)0xFFFFFFF, Module1.Host(hObj).DefaultsRan);
+        }
+
+        [Fact]
         public void SizeAndVisibility()
         {
             Interfaces.Vessel v = NewVessel();

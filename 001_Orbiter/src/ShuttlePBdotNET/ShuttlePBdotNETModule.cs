@@ -14,11 +14,11 @@ namespace ShuttlePBdotNET
         }
         public IntPtr InitVessel(IntPtr vessel, int flightModel)
         {
-            return Vessel.Init(vessel, flightModel, new ShuttlePB());
+            return Orbiter.Wrapper.Vessel.Init(vessel, flightModel, new ShuttlePB());
         }
         public void ExitVessel(IntPtr vessel)
         {
-            Vessel.Exit(vessel);
+            Orbiter.Wrapper.Vessel.Exit(vessel);
         }
     }
 }
