@@ -28,7 +28,7 @@ Public Class MyVesselClass
             MyVessel2 = value
         End Set
     End Property
-    Public Property This() As Orbiter.Interfaces.Vessel Implements Vessel.This
+    Public Property This() As Orbiter.Interfaces.Vessel Implements Vessel2.This
         Get
             Return MyVessel
         End Get
