@@ -206,7 +206,9 @@ namespace Orbiter.Wrapper.Tests
             ANIMATIONCOMP* child = (ANIMATIONCOMP*)v.AddAnimationComponent(animation, 0.5, 1, rotation, parent);
             Assert.True(((ANIMATIONCOMP*)parent)->parent == null && child->parent == parent.ToPointer());
             Assert.True(child->trans == native);
-            Assert.Equal(2, Module1.Host(v.Handle).Animations[(int)animation].Count);
+            var kept = Module1.Host(v.Handle).Animations[(int)animation];
+            Assert.Equal(0.5, kept.State);
+            Assert.Equal(2, kept.Components.Count);
         }
 
         [Fact]

@@ -24,7 +24,7 @@ internal class HostVessel
     public List<(string Name, IntPtr Handle, VECTOR3 Offset)> Meshes = new List<(string, IntPtr, VECTOR3)>();
     public List<(IntPtr Thruster, double LengthScale, double WidthScale, double LengthOffset, IntPtr Texture)> Exhausts =
         new List<(IntPtr, double, double, double, IntPtr)>();
-    public List<List<IntPtr>> Animations = new List<List<IntPtr>>();
+    public List<(double State, List<IntPtr> Components)> Animations = new List<(double, List<IntPtr>)>();
 }
 
 internal static unsafe class Module1
@@ -231,15 +231,14 @@ internal static unsafe class Module1
 
     public static uint yp(VESSEL* v, double initialState)
     {
-        S(v).Animations.Add(new List<IntPtr>());
-        Set(v, "animation" + (S(v).Animations.Count - 1), initialState);
+        S(v).Animations.Add((initialState, new List<IntPtr>()));
         return (uint)S(v).Animations.Count - 1;
     }
     public static void* yq(VESSEL* v, uint animation, double state0, double state1, MGROUP_TRANSFORM* trans, void* parent)
     {
         ANIMATIONCOMP* c = (ANIMATIONCOMP*)Marshal.AllocHGlobal(sizeof(ANIMATIONCOMP));
         *c = new ANIMATIONCOMP { state0 = state0, state1 = state1, trans = trans, parent = parent };
-        S(v).Animations[(int)animation].Add((IntPtr)c);
+        S(v).Animations[(int)animation].Components.Add((IntPtr)c);
         return c;
     }
 
