@@ -22,25 +22,24 @@ namespace Orbiter.Wrapper.Tests
             public Rotation(MGROUP_ROTATION* native) { SetNative((MGROUP_TRANSFORM*)native); }
         }
 
-        static Interfaces.Vessel NewVessel()
+        static Shuttle NewShuttle()
         {
             Shuttle shuttle = new Shuttle();
             Vessel.Init(Module1.CreateVessel("GL-01", "DeltaGlider"), 2, shuttle);
-            return shuttle.This;
+            return shuttle;
         }
+
+        static Interfaces.Vessel NewVessel() => NewShuttle().This;
 
         [Fact]
         public void Identity()
         {
-            IntPtr hObj = Module1.CreateVessel("GL-02", "DeltaGlider");
-            Shuttle shuttle = new Shuttle();
-            Vessel.Init(hObj, 1, shuttle);
-            Interfaces.Vessel v = shuttle.This;
-            Assert.Equal(hObj, v.Handle);
-            Assert.Equal("GL-02", v.Name);
+            Interfaces.Vessel v = NewVessel();
+            Assert.Equal("GL-01", Marshal.PtrToStringAnsi(Module1.Host(v.Handle).Name));
+            Assert.Equal("GL-01", v.Name);
             Assert.Equal("DeltaGlider", v.ClassName);
-            Assert.Equal(1, v.FlightModel);
-            Module1.Host(hObj).Values["damageModel"] = 1;
+            Assert.Equal(2, v.FlightModel);
+            Module1.Host(v.Handle).Values["damageModel"] = 1;
             Assert.Equal(1, v.DamageModel);
             Assert.False(v.FocusEnabled);
             v.FocusEnabled = true;
@@ -50,11 +49,9 @@ namespace Orbiter.Wrapper.Tests
         [Fact]
         public void Vessel2BaseSendsEachCallbackToTheHostDefault()
         {
-            IntPtr hObj = Module1.CreateVessel("GL-03", "DeltaGlider");
-            Shuttle shuttle = new Shuttle();
-            Vessel.Init(hObj, 1, shuttle);
+            Shuttle shuttle = NewShuttle();
             foreach (var step in Host.Session) step.Send(shuttle.Base);
-            Assert.Equal((Vessel2Callback)0xFFFFFFF, Module1.Host(hObj).DefaultsRan);
+            Assert.Equal((Vessel2Callback)0xFFFFFFF, Module1.Host(shuttle.This.Handle).DefaultsRan);
         }
 
         [Fact]
