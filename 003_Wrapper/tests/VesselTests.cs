@@ -221,8 +221,9 @@ namespace Orbiter.Wrapper.Tests
             OAPI.Pause = false;
 
             IntPtr earth = Module1.CreatePlanet(new ATMCONST { p0 = 101325, RD = 1, RDV = 2, lapserate = 3, T0 = 288, altlimit = 2e5, gamma = 1.4, R = 286.91, k = 5, C0 = new VECTOR3 { z = 6 } });
-            AtmosphereConstants atm = OAPI.GetPlanetAtmConstants(earth);
+            AtmosphereConstants atm = OAPI.GetPlanetAtmConstants(earth).Value;
             Assert.Equal(new[] { 101325, 1, 2, 3, 288, 2e5, 1.4, 286.91, 5, 6 }, new[] { atm.P0, atm.RD, atm.RDV, atm.LapseRate, atm.T0, atm.AltLimit, atm.Gamma, atm.R, atm.K, atm.C0.Z });
+            Assert.Null(OAPI.GetPlanetAtmConstants(new IntPtr(-1)));
 
             Assert.Equal(0.25 / (Math.PI * 4 * 0.5), OAPI.GetInducedDrag(0.5, 4, 0.5), 12);
             Assert.Equal(new[] { 0, 0.5, 1, 1, Math.Sqrt(8.0 / 15) }, new[] { OAPI.GetWaveDrag(0.5, 1, 2, 3, 1), OAPI.GetWaveDrag(1.5, 1, 2, 3, 1), OAPI.GetWaveDrag(2, 1, 2, 3, 1), OAPI.GetWaveDrag(2.5, 1, 2, 3, 1), OAPI.GetWaveDrag(4, 1, 2, 3, 1) });

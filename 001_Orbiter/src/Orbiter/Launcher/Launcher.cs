@@ -18,6 +18,7 @@ namespace Orbiter.Launcher
             filename = Path.GetFileName(ext.Location);
             root = Path.GetDirectoryName(ext.Location);
             AppDomain domain=AppDomain.CreateDomain(ext.Location);
+            AppDomain.Unload(domain);
             asl = Assembly.LoadFrom(Path.Combine(Path.Combine(root, "DotNET"), filename));
             // an initialised instance of the VesselModule
             Type[] types=null;

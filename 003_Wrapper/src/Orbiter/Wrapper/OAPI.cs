@@ -8,12 +8,12 @@ namespace Orbiter.Wrapper
     {
         /// <summary>
         /// Copies each field out of the native ATMCONST into a managed value, so the result stays
-        /// valid after the native struct changes; a null pointer returned for the body is
-        /// dereferenced without a check.
+        /// valid after the native struct changes; null for a body that has no atmosphere.
         /// </summary>
-        unsafe public static AtmosphereConstants GetPlanetAtmConstants(global::System.IntPtr body)
+        unsafe public static AtmosphereConstants? GetPlanetAtmConstants(global::System.IntPtr body)
         {
             ATMCONST* native = Module1.oapiGetPlanetAtmConstants(body.ToPointer());
+            if (native == null) return null;
             return new AtmosphereConstants(
                 native->p0, 
                 native->RD, 
