@@ -10,35 +10,28 @@ namespace Orbiter.Launcher
         private VesselModule vesselModule;
         public Launcher()
         {
-            Assembly asl = null;
-            Assembly ext;
-            string filename=null;
-            string root=null;
-            ext = Assembly.GetExecutingAssembly();
-            filename = Path.GetFileName(ext.Location);
-            root = Path.GetDirectoryName(ext.Location);
-            AppDomain domain=AppDomain.CreateDomain(ext.Location);
+            Assembly launcherAssembly = Assembly.GetExecutingAssembly();
+            string filename = Path.GetFileName(launcherAssembly.Location);
+            string root = Path.GetDirectoryName(launcherAssembly.Location);
+            AppDomain domain = AppDomain.CreateDomain(launcherAssembly.Location);
             AppDomain.Unload(domain);
-            asl = Assembly.LoadFrom(Path.Combine(Path.Combine(root, "DotNET"), filename));
+            Assembly addOnAssembly = Assembly.LoadFrom(Path.Combine(root, "DotNET", filename));
             // an initialised instance of the VesselModule
-            Type[] types=null;
-            int t;
             Type interfaceType = typeof(VesselModule);
-            if (asl != null)
+            if (addOnAssembly != null)
             {
-                types = asl.GetTypes();
-                for (t = 0; t < types.Length; t++)
+                Type[] types = addOnAssembly.GetTypes();
+                for (int t = 0; t < types.Length; t++)
                 {
                     Type type = types[t];
                     if (interfaceType.IsAssignableFrom(type))
                     {
-                        vesselModule = (VesselModule)asl.CreateInstance(type.FullName);
+                        vesselModule = (VesselModule)addOnAssembly.CreateInstance(type.FullName);
                         break;
                     }
                 }
             }
-            IntPtr handle = Module1.dllHandle;
-            vesselModule.InitModule(handle);
+            vesselModule.InitModule(Module1.dllHandle);
 
         }
 
