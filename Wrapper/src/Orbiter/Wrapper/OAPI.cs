@@ -10,7 +10,7 @@ namespace Orbiter.Wrapper
         /// Copies each field out of the native ATMCONST into a managed value, so the result stays
         /// valid after the native struct changes; null for a body that has no atmosphere.
         /// </summary>
-        unsafe public static AtmosphereConstants? GetPlanetAtmConstants(global::System.IntPtr body)
+        unsafe public static AtmosphereConstants? GetPlanetAtmConstants(IntPtr body)
         {
             ATMCONST* native = Module1.oapiGetPlanetAtmConstants(body.ToPointer());
             if (native == null) return null;
@@ -30,43 +30,41 @@ namespace Orbiter.Wrapper
         public static double GetInducedDrag(double cl, double aspectRatio, double efficiency) {
             return Module1.oapiGetInducedDrag(cl, aspectRatio, efficiency);
         }
-        public static double GetWaveDrag(double mach, double mach1, double mach2, double mach3, double maximumWaveDragCooefficient ) {
-            return Module1.oapiGetWaveDrag(mach, mach1, mach2, mach3, maximumWaveDragCooefficient);
+        public static double GetWaveDrag(double mach, double mach1, double mach2, double mach3, double maximumWaveDragCoefficient ) {
+            return Module1.oapiGetWaveDrag(mach, mach1, mach2, mach3, maximumWaveDragCoefficient);
         }
         /// <summary>
         /// Passes the address held by reference straight to native code, which keeps it; that
         /// memory must stay allocated and unmoved for as long as the particle stream reads from it.
         /// </summary>
         unsafe public static void ParticleSetLevelReference(IntPtr particleStream, DoublePointer reference) {
-            global::System.IntPtr pointer = reference.Native;
-            Module1.oapiParticleSetLevelRef(particleStream.ToPointer(), (double*)pointer.ToPointer());
+            Module1.oapiParticleSetLevelRef(particleStream.ToPointer(), (double*)reference.Native.ToPointer());
         }
         /// <summary>
         /// The ANSI copy of name is freed right after the native call, so the native side must not
         /// keep the char pointer.
         /// </summary>
-        unsafe public static global::System.IntPtr LoadMeshGlobal(string name) {
-            global::System.IntPtr result;
+        unsafe public static IntPtr LoadMeshGlobal(string name) {
             // Allocated on the unmanaged heap because native code needs a stable null-terminated
             // ANSI string.
-            global::System.IntPtr cname = Marshal.StringToHGlobalAnsi(name);
-            result = new IntPtr(Module1.oapiLoadMeshGlobal((sbyte*)cname));
+            IntPtr cname = Marshal.StringToHGlobalAnsi(name);
+            IntPtr result = new IntPtr(Module1.oapiLoadMeshGlobal((sbyte*)cname));
             Marshal.FreeHGlobal(cname);
             return result;
         }       
-        unsafe public static global::System.IntPtr CreateTextureSurface(int width, int height ) {
+        unsafe public static IntPtr CreateTextureSurface(int width, int height ) {
             return new IntPtr(Module1.oapiCreateTextureSurface(width, height));
         }
-        unsafe public static global::System.IntPtr GetTextureHandle(IntPtr mesh, uint textureIndex ) {
+        unsafe public static IntPtr GetTextureHandle(IntPtr mesh, uint textureIndex ) {
             return new IntPtr(Module1.oapiGetTextureHandle(mesh.ToPointer(), textureIndex));
         }
         /// <summary>
         /// Uses UInt32.MaxValue as the color key when none is given.
         /// </summary>
-        unsafe public static void Blt( global::System.IntPtr target, global::System.IntPtr source, int targetX, int targetY, int sourceX, int sourceY, int width, int height ) {
+        unsafe public static void Blt( IntPtr target, IntPtr source, int targetX, int targetY, int sourceX, int sourceY, int width, int height ) {
             Blt(target, source, targetX, targetY, sourceX, sourceY, width, height, UInt32.MaxValue);
         }
-        unsafe public static void Blt(global::System.IntPtr target, global::System.IntPtr source, int targetX, int targetY, int sourceX, int sourceY, int width, int height, uint colorKey) {
+        unsafe public static void Blt(IntPtr target, IntPtr source, int targetX, int targetY, int sourceX, int sourceY, int width, int height, uint colorKey) {
             Module1.oapiBlt(target.ToPointer(), source.ToPointer(), targetX, targetY, sourceX, sourceY, width, height, colorKey);
         }
         /// <summary>
