@@ -19,7 +19,7 @@ namespace Orbiter.Wrapper
             get { return native->mesh; }
             set { native->mesh = value; }
         }
-        public unsafe virtual System.IntPtr Native {
+        public unsafe virtual IntPtr Native {
             get { return new IntPtr(native); }
         }
     

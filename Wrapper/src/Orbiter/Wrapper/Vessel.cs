@@ -356,13 +356,10 @@ namespace Orbiter.Wrapper
         /// animation that references it; parent is null for a top-level component.
         /// </summary>
         unsafe public virtual IntPtr AddAnimationComponent(uint animation, double state0, double state1, Orbiter.Interfaces.MeshGroupTransformation transformation) {
-            IntPtr pTransformation = transformation.Native;
-            return new IntPtr( Module1.yq( vessel, animation, state0, state1, (MGROUP_TRANSFORM*)pTransformation.ToPointer(), null));
+            return new IntPtr( Module1.yq( vessel, animation, state0, state1, (MGROUP_TRANSFORM*)transformation.Native.ToPointer(), null));
         }
         unsafe public virtual IntPtr AddAnimationComponent(uint animation, double state0, double state1, Orbiter.Interfaces.MeshGroupTransformation transformation, IntPtr parent) {
-            IntPtr pTransformation = transformation.Native;
-            IntPtr pParent = parent;
-            return new IntPtr( Module1.yq( vessel, animation, state0, state1, (MGROUP_TRANSFORM*)pTransformation.ToPointer(), pParent.ToPointer()));
+            return new IntPtr( Module1.yq( vessel, animation, state0, state1, (MGROUP_TRANSFORM*)transformation.Native.ToPointer(), parent.ToPointer()));
         }
         #endregion
 
@@ -434,7 +431,7 @@ namespace Orbiter.Wrapper
         unsafe public virtual void AddBeacon(Orbiter.Interfaces.BeaconLightSpecification beacon ) {
             // Hands over the beacon's native pointer, so the beacon specification must stay
             // allocated while the vessel uses it.
-            Module1.yy(vessel, (BEACONLIGHTSPEC*)((IntPtr)beacon.Native).ToPointer());
+            Module1.yy(vessel, (BEACONLIGHTSPEC*)beacon.Native.ToPointer());
         }
 
         //Attitude control

@@ -52,13 +52,13 @@ namespace Orbiter.Wrapper
         unsafe public virtual double LiftCoefficient(double angleOfAttack) {
             return Module1.LiftCoefficient(vessel2, angleOfAttack);
         }
-        unsafe public virtual void SetClassCaps(System.IntPtr configuration) {
+        unsafe public virtual void SetClassCaps(IntPtr configuration) {
             Module1.re(vessel2, configuration);	
         }
-        unsafe public virtual void SaveState(System.IntPtr scenario) {
+        unsafe public virtual void SaveState(IntPtr scenario) {
             Module1.rf(vessel2, scenario);
         }
-        unsafe public virtual void LoadStateEx(System.IntPtr scenario, System.IntPtr status) {
+        unsafe public virtual void LoadStateEx(IntPtr scenario, IntPtr status) {
             Module1.rg(vessel2, scenario, status);
         }
         unsafe public virtual void SetStateEx(Orbiter.Interfaces.VesselStatus2 status) {
@@ -85,13 +85,12 @@ namespace Orbiter.Wrapper
         /// </summary>
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool PlaybackEvent(double simt, double event_t, string event_type, string event_name) {
-            bool result = Module1.rm(vessel2, simt, event_t, event_type, event_name);
-            return result;
+            return Module1.rm(vessel2, simt, event_t, event_type, event_name);
         }
-        unsafe public virtual void VisualCreated(System.IntPtr vis, int refCount) {
+        unsafe public virtual void VisualCreated(IntPtr vis, int refCount) {
             Module1.rn(vessel2, vis, refCount);
         }
-        unsafe public virtual void VisualDestroyed(System.IntPtr vis, int refCount) {
+        unsafe public virtual void VisualDestroyed(IntPtr vis, int refCount) {
             Module1.ro(vessel2, vis, refCount);
         }
         unsafe public virtual void DrawHUD(int mode, Orbiter.Interfaces.HudPaintSpecification hps, IntPtr hDC) {
@@ -122,51 +121,42 @@ namespace Orbiter.Wrapper
         /// Returns the native result unchanged; the meaning of its value is set by the engine.
         /// </summary>
         unsafe public virtual int ConsumeDirectKey(IntPtr keyState) {
-            int result =  Module1.rx(vessel2, keyState);
-            return result;
+            return Module1.rx(vessel2, keyState);
         }
 
         /// <summary>
         /// down is marshalled as a one-byte bool to match the native parameter.
         /// </summary>
         unsafe public virtual int ConsumeBufferedKey(int key, [MarshalAs(UnmanagedType.U1)]bool down, IntPtr keyState) {
-            int result = Module1.ry(vessel2, key, down, keyState);
-            return result;
+            return Module1.ry(vessel2, key, down, keyState);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool LoadGenericCockpit() {
-            bool result = Module1.rz(vessel2);
-            return result;
+            return Module1.rz(vessel2);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool LoadPanel(int id) {
-            bool result = Module1.sa(vessel2, id);
-            return result;
+            return Module1.sa(vessel2, id);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool PanelMouseEvent(int id, int mouseEvent, int mx, int my ) {
-            bool result = Module1.sb(vessel2, id, mouseEvent, mx, my);
-            return result;
+            return Module1.sb(vessel2, id, mouseEvent, mx, my);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool PanelRedrawEvent(int id, int mouseEvent, IntPtr surface) {
-            bool result = Module1.sc(vessel2, id, mouseEvent, surface);
-            return result;
+            return Module1.sc(vessel2, id, mouseEvent, surface);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool LoadVC(int id) {
-            bool result = Module1.sd(vessel2, id);
-            return result;
+            return Module1.sd(vessel2, id);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool VCMouseEvent( int id, int mouseEvent, Orbiter.Interfaces.Vector3 p ) {
-            bool result = Module1.se(vessel2, id, mouseEvent, p);
-            return result;
+            return Module1.se(vessel2, id, mouseEvent, p);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         unsafe public virtual bool VCRedrawEvent(int id, int mouseEvent, IntPtr surface) {
-            bool result = Module1.sf(vessel2, id, mouseEvent, surface);
-            return result;
+            return Module1.sf(vessel2, id, mouseEvent, surface);
         }
         /// <summary>
         /// Standard dispose pattern; with no finalizer and empty ReleaseResources, disposing is the
