@@ -1,15 +1,9 @@
-using Microsoft.VisualC;
-using System.Runtime.CompilerServices;
-
-
-[DebugInfoInPDB, MiscellaneousBits(64), NativeCppClass]
 internal struct NativeBufferRef
 {
     /// <summary>
     /// Native assignment helper; the copy is done by Module1.uy, and both pointers must point at
     /// live instances.
     /// </summary>
-    [SpecialName]
     public static unsafe void AssignRange(NativeBufferRef* target, NativeBufferRef* source)
     {
         Module1.uy(target, source);
